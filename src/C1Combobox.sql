@@ -1,0 +1,6 @@
+CREATE TABLE GattierungK (GattierungK_ID INTEGER PRIMARY KEY);
+CREATE TABLE GattierungP (GattierungP_ID INTEGER PRIMARY KEY, GattierungK_ID INTEGER, HGShed_ID INTEGER,
+  Lieferant_ID INTEGER, LieferantNr TEXT, Lieferant TEXT, Verpackung_ID INTEGER, Stk_Menge_kg REAL, EntnahmeGewichte TEXT);
+CREATE TABLE HGShed (HGShed_ID INTEGER PRIMARY KEY, HGShedTxT TEXT);
+CREATE TABLE Verpackung (Verpackung_ID INTEGER PRIMARY KEY, Verpackung TEXT);
+CREATE TABLE HGBestand (HGBestand_ID INTEGER PRIMARY KEY, HGShed_ID INTEGER, Lieferant_ID INTEGER);
