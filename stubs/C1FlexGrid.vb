@@ -146,6 +146,11 @@ Namespace Global.C1.Win.C1FlexGrid
             End Get
         End Property
 
+        ' A key with Ctrl is a command (Ctrl+C), not the start of an edit.
+        Public Overrides Function KeyEntersEditMode(e As KeyEventArgs) As Boolean
+            Return Not e.Control AndAlso MyBase.KeyEntersEditMode(e)
+        End Function
+
         Public Overrides Sub InitializeEditingControl(rowIndex As Integer, initialFormattedValue As Object, style As DataGridViewCellStyle)
             If Map Is Nothing Then
                 MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, style)
@@ -178,6 +183,7 @@ Namespace Global.C1.Win.C1FlexGrid
         Public Shadows ReadOnly Property Rows As RowCollection
         Public ReadOnly Property Styles As New CellStyleCollection()
         Public Property AllowFiltering As Boolean
+        Public Property AutoClipboard As Boolean
         ' The maker's layout and look, kept as given.
         Public Property AutoResize As Boolean
         Public Property ColumnInfo As String
@@ -194,12 +200,6 @@ Namespace Global.C1.Win.C1FlexGrid
         Public WriteOnly Property AllowDragging As AllowDraggingEnum
             Set(value As AllowDraggingEnum)
                 AllowUserToOrderColumns = value <> AllowDraggingEnum.None
-            End Set
-        End Property
-
-        Public WriteOnly Property AutoClipboard As Boolean
-            Set(value As Boolean)
-                ClipboardCopyMode = If(value, DataGridViewClipboardCopyMode.EnableWithoutHeaderText, DataGridViewClipboardCopyMode.Disable)
             End Set
         End Property
 
@@ -286,6 +286,14 @@ Namespace Global.C1.Win.C1FlexGrid
             End If
             MyBase.OnCellFormatting(e)
         End Sub
+
+        ' With AutoClipboard, Ctrl+C copies the shown cells of the selected rows.
+        Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
+            If Not AutoClipboard OrElse e.KeyData <> (Keys.Control Or Keys.C) OrElse SelectedRows.Count = 0 Then Return MyBase.ProcessDataGridViewKey(e)
+            Clipboard.SetText(String.Join(vbCrLf, From shown As DataGridViewRow In SelectedRows Order By shown.Index
+                Select String.Join(vbTab, From cell As DataGridViewCell In shown.Cells Where cell.Visible Select cell.FormattedValue)))
+            Return True
+        End Function
 
         ' With AllowFiltering, a right click on a column header offers that column's shown values.
         Protected Overrides Sub OnColumnHeaderMouseClick(e As DataGridViewCellMouseEventArgs)
