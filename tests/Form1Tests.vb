@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class Form1Tests
     ' Points the OLE DB stand-in at a new folder; with rows given, makes its database from src/C1Combobox.sql.
     Private Shared Function NewForm(Optional rows As String = Nothing) As Form1
@@ -46,7 +44,7 @@ Public Class Form1Tests
                          grid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
             Assert.Equal(3L, grid(2, 3))
             Assert.Equal("West", Cell(form, 2, 3).FormattedValue)
-            Assert.Equal("1,500", Cell(form, 2, 9).FormattedValue)
+            Assert.Equal(1500.ToString("#,###"), Cell(form, 2, 9).FormattedValue)
         End Using
     End Sub
 
