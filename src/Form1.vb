@@ -111,7 +111,7 @@ Public Class Form1
             If dt Is Nothing Then Exit Sub
 
             Dim suppliers = dt.AsEnumerable() _
-            .Select(Function(r) r.Field(Of Object)("Lieferant_ID").ToString()) _
+            .Select(Function(r) r("Lieferant_ID").ToString()) _
             .Distinct()
             For Each supplierID As String In suppliers
                 ' The cache lives as long as the form, so a reload fetches sheds only for

@@ -19,7 +19,7 @@ Public Class Form1Tests
 
     Private Const Sheds As String = "INSERT INTO HGShed VALUES (1, 'Nord'), (2, 'Süd'), (3, 'West');
         INSERT INTO HGBestand VALUES (1, 2, 10), (2, 3, 10), (3, 1, 20);
-        INSERT INTO GattierungK VALUES (1);
+        INSERT INTO GattierungK VALUES (1), (2);
         INSERT INTO GattierungP VALUES (7, 1, 3, 10, 'L10', 'Lieferant 10', NULL, 1500, 'x'), (5, 1, 1, 20, 'L20', 'Lieferant 20', NULL, 20, 'y'),
             (9, 1, NULL, 30, 'L30', 'Lieferant 30', NULL, 5, 'z');"
 
@@ -39,34 +39,34 @@ Public Class Form1Tests
     Public Sub LoadShowsPositionsWithShedNames()
         Using form As Form1 = NewForm(Sheds)
             Dim grid = form.DGGL
-            Assert.Equal({5L, 7L, 9L}, Enumerable.Range(1, 3).Select(Function(r) grid(r, 2)))
+            Assert.Equal({5L, 7L, 9L}, Enumerable.Range(2, 3).Select(Function(r) grid(r, 2)))
             Assert.Equal({"Shed-Nr.", "Supplier", "Verpackung", "Anzahl", "Zähler"},
                          grid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.HeaderText))
-            Assert.Equal(3L, grid(2, 3))
-            Assert.Equal("West", Cell(form, 2, 3).FormattedValue)
-            Assert.Equal(1500.ToString("#,###"), Cell(form, 2, 9).FormattedValue)
+            Assert.Equal(3L, grid(3, 3))
+            Assert.Equal("West", Cell(form, 3, 3).FormattedValue)
+            Assert.Equal(1500.ToString("#,###"), Cell(form, 3, 9).FormattedValue)
         End Using
     End Sub
 
     <Fact>
     Public Sub ChoosingAShedOffersOnlyTheSuppliersSheds()
         Using form As Form1 = NewForm(Sheds)
-            Dim box = Offered(form, 2)
+            Dim box = Offered(form, 3)
             Assert.Equal({"Süd", "West"}, box.Items.Cast(Of String))
             box.SelectedItem = "Süd"
             Assert.True(form.DGGL.EndEdit())
-            form.DGGL.CurrentCell = Cell(form, 1, 3)
-            Assert.Equal(2L, CType(form.DGGL.DataSource, DataTable).Rows(1)("HGShed_ID"))
-            Assert.Same(form.DGGL.Styles.Normal, Cell(form, 2, 3).Tag)
-            Assert.Equal("Süd", Cell(form, 2, 3).FormattedValue)
-            Assert.Equal({"Nord"}, Offered(form, 1).Items.Cast(Of String))
+            form.DGGL.CurrentCell = Cell(form, 2, 3)
+            Assert.Equal(2L, CType(form.DGGL.DataSource, DataTable).Rows(2)("HGShed_ID"))
+            Assert.Same(form.DGGL.Styles.Normal, Cell(form, 3, 3).Tag)
+            Assert.Equal("Süd", Cell(form, 3, 3).FormattedValue)
+            Assert.Equal({"Nord"}, Offered(form, 2).Items.Cast(Of String))
         End Using
     End Sub
 
     <Fact>
     Public Sub SupplierWithoutStockIsOfferedNoShed()
         Using form As Form1 = NewForm(Sheds)
-            Assert.Empty(Offered(form, 3).Items)
+            Assert.Empty(Offered(form, 4).Items)
         End Using
     End Sub
 
