@@ -203,7 +203,7 @@ Public Class Form1
             Try
                 ' This drops the per-supplier style set in BeforeEdit, so the filtered list
                 ' applies only while that cell is edited.
-                DGGL.SetCellStyle(DGGL.Row, DGGL.Col, DGGL.Styles.Normal)
+                DGGL.SetCellStyle(DGGL.Row, DGGL.Col, CType(Nothing, CellStyle))
             Catch ex As Exception
                 ' do nothing
             End Try

@@ -130,7 +130,8 @@ Namespace Global.C1.Win.C1FlexGrid
         End Property
     End Class
 
-    ' A cell that shows and edits its value through the DataMap of its own style, else of its column's.
+    ' A cell that shows and edits its value through the DataMap of its own style, else of its column's;
+    ' Normal, the root style, defines every element, so as a cell's style it shows no map.
     Friend Class MapCell
         Inherits DataGridViewTextBoxCell
 
@@ -263,7 +264,7 @@ Namespace Global.C1.Win.C1FlexGrid
 
         Friend Function DataMap(row As Integer, col As Integer) As IDictionary
             For Each style As CellStyle In {MyBase.Rows(row).Cells(col).Tag, Columns(col).Tag}
-                If style IsNot Nothing AndAlso style.DataMap IsNot Nothing Then Return style.DataMap
+                If style IsNot Nothing AndAlso (style.DataMap IsNot Nothing OrElse style Is Styles.Normal) Then Return style.DataMap
             Next
             Return Nothing
         End Function

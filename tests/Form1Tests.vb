@@ -57,7 +57,6 @@ Public Class Form1Tests
             Assert.True(form.DGGL.EndEdit())
             form.DGGL.CurrentCell = Cell(form, 2, 3)
             Assert.Equal(2L, CType(form.DGGL.DataSource, DataTable).Rows(2)("HGShed_ID"))
-            Assert.Same(form.DGGL.Styles.Normal, Cell(form, 3, 3).Tag)
             Assert.Equal("Süd", Cell(form, 3, 3).FormattedValue)
             Assert.Equal({"Nord"}, Offered(form, 2).Items.Cast(Of String))
         End Using
