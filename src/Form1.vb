@@ -96,7 +96,7 @@ Public Class Form1
                 .Cols(10).TextAlign = TextAlignEnum.CenterCenter
             End With
 
-            DGGShedist()
+            DGGShedList()
             Cursor.Current = Cursors.Default
 
         Catch ex As Exception
@@ -105,7 +105,7 @@ Public Class Form1
             Cursor.Current = Cursors.Default
         End Try
     End Sub
-    Sub DGGShedist()
+    Sub DGGShedList()
         Try
             Dim dt As DataTable = CType(DGGL.DataSource, DataTable)
             If dt Is Nothing Then Exit Sub
@@ -130,7 +130,7 @@ Public Class Form1
                 End If
             Next
         Catch ex As Exception
-            Debug.WriteLine("Error in DGGShedist: " & ex.Message)
+            Debug.WriteLine("Error in DGGShedList: " & ex.Message)
         Finally
 
         End Try
@@ -188,7 +188,7 @@ Public Class Form1
     Private Sub DGGL_BeforeEdit(sender As Object, e As C1.Win.C1FlexGrid.RowColEventArgs) Handles DGGL.BeforeEdit
         If e.Col = 3 Then
             ' Column 4 holds Lieferant_ID, and its text must match the keys built with ToString in
-            ' DGGShedist.
+            ' DGGShedList.
             Dim supplierID As String = DGGL(e.Row, 4).ToString
 
             ' Suppliers without a cached style keep the column's universal map, so every shed is
