@@ -29,7 +29,7 @@ Public Class Form1
             DGGL.DataSource = Nothing
             ' Row 0 is the fixed header row and is kept; only data rows are removed before
             ' rebinding.
-            DGGL.Rows.RemoveRange(1, (DGGL.Rows.Count - 1))
+            DGGL.Rows.RemoveRange(1, DGGL.Rows.Count - 1)
 
             SqlStr = "SELECT " &
                      "GattierungK.GattierungK_ID, " &
@@ -131,8 +131,6 @@ Public Class Form1
             Next
         Catch ex As Exception
             Debug.WriteLine("Error in DGGShedList: " & ex.Message)
-        Finally
-
         End Try
     End Sub
     Public Function GetFilteredShedListFromDB(supplierID As String) As DataTable
